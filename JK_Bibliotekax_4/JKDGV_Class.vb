@@ -150,11 +150,9 @@ Public Class JKDGV_Class
         Wiersz_Sumowania.Text = "Suma  " & String.Join("   ", sumy)
     End Sub
 
-    ''' <summary>Rows as high as their wrapped text.</summary>
-    Private Sub DGV_RowsAdded(sender As Object, e As DataGridViewRowsAddedEventArgs) Handles DGV.RowsAdded
-        For i = e.RowIndex To e.RowIndex + e.RowCount - 1
-            DGV.AutoResizeRow(i)
-        Next
+    ''' <summary>Rows as high as their wrapped text, also once the grid is shown.</summary>
+    Private Sub DGV_VisibleChanged(sender As Object, e As EventArgs) Handles DGV.VisibleChanged, DGV.DataBindingComplete
+        If DGV.Visible Then DGV.AutoResizeRows()
     End Sub
 
     ''' <summary>Auto search: typing filters the rows by the current column; Backspace takes a letter back, Escape clears.</summary>
