@@ -155,10 +155,13 @@ Public Class JKDGV_Class
         If DGV.Visible Then DGV.AutoResizeRows()
     End Sub
 
-    ''' <summary>Auto search: typing filters the rows by the current column; Backspace takes a letter back, Escape clears.</summary>
+    ''' <summary>Auto search: typing filters the rows by the column current when it began; Backspace takes a letter back, Escape clears.</summary>
     Private Sub DGV_KeyPress(sender As Object, e As KeyPressEventArgs) Handles DGV.KeyPress
-        If CheckBox_AutoSzukanie Is Nothing OrElse Not CheckBox_AutoSzukanie.Checked OrElse DGV.CurrentCell Is Nothing Then Exit Sub
-        If DGV.CurrentCell.OwningColumn.DataPropertyName = "" Then Exit Sub
+        If CheckBox_AutoSzukanie Is Nothing OrElse Not CheckBox_AutoSzukanie.Checked Then Exit Sub
+        If Filtr_Tekst = "" Then
+            If DGV.CurrentCell Is Nothing OrElse DGV.CurrentCell.OwningColumn.DataPropertyName = "" Then Exit Sub
+            Filtr_Kolumna = DGV.CurrentCell.OwningColumn.DataPropertyName
+        End If
         Select Case e.KeyChar
             Case ChrW(Keys.Escape) : Filtr_Tekst = ""
             Case ChrW(Keys.Back) : If Filtr_Tekst <> "" Then Filtr_Tekst = Filtr_Tekst.Remove(Filtr_Tekst.Length - 1)
@@ -166,7 +169,6 @@ Public Class JKDGV_Class
                 If Char.IsControl(e.KeyChar) Then Exit Sub
                 Filtr_Tekst &= e.KeyChar
         End Select
-        Filtr_Kolumna = DGV.CurrentCell.OwningColumn.DataPropertyName
         Filtruj()
         e.Handled = True
     End Sub

@@ -5,7 +5,11 @@
 ''' this returns 2.
 ''' </summary>
 Module Program
+    ''' <summary>The licence state as the program starts, before any test changes it.</summary>
+    Public Wersja_Demo_Na_Starcie As Boolean
+
     Function Main(args As String()) As Integer
+        Wersja_Demo_Na_Starcie = JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo
         If args.Length = 1 AndAlso IsNumeric(args(0)) Then
             JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo = False
             Dim f = Uruchom()

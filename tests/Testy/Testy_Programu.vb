@@ -59,6 +59,7 @@ Public Class Testy_Programu
 
     <Fact>
     Sub Wersja_demo_nie_generuje()
+        Assert.True(Wersja_Demo_Na_Starcie)
         Od_Nowa(True)
         Na_Watku_UI(Sub()
                         Dim f = Uruchom()
@@ -106,6 +107,35 @@ Public Class Testy_Programu
                         Assert.StartsWith("Blad! => ", linia.Text)
                     End Sub)
         Assert.Contains("Blad! => ", IO.File.ReadAllText(Plik("..\Testy_bledy.log")))
+    End Sub
+
+    ''' <summary>The grids: the refresh button reloads both, typing filters by the current column, and the context menu shows only the columns not locked.</summary>
+    <Fact>
+    Sub Siatki_odswiezanie_szukanie_i_kolumny_do_pokazania()
+        Od_Nowa(True)
+        Na_Watku_UI(Sub()
+                        Dim f = Uruchom()
+                        Wybierz_WZ(f, "WZ/1/2026")
+                        Sql("INSERT INTO cdn.tranag (trn_typdokumentu, trn_rodzaj, trn_numerpelny, trn_magzrdid) VALUES (306, 306000, 'WZ/3/2026', 1); UPDATE cdn.traselem SET trs_ilosc = 4 WHERE trs_trsid = 1")
+                        f.Button_Odswiez.PerformClick()
+                        Assert.Equal(3, f.DGV_DOK.Rows.Count)
+                        Assert.Contains(4D, f.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(w) CDec(w.Cells("TrS_Ilosc").Value)))
+
+                        f.DGV.CurrentCell = f.DGV.Rows(0).Cells("Tre_TwrKod")
+                        Dim pisz = GetType(Control).GetMethod("OnKeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                        For Each znak In "t2"
+                            pisz.Invoke(f.DGV, {New KeyPressEventArgs(znak)})
+                        Next
+                        Assert.Equal({"T2"}, f.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(w) w.Cells("Tre_TwrKod").Value))
+                        f.JKDGV.Usun_Filtry_DGV()
+                        Assert.Equal(3, f.DGV.Rows.Count)
+
+                        f.DGV.ContextMenuStrip.Show(f.DGV, 5, 5)
+                        Dim kolumny = CType(f.DGV.ContextMenuStrip.Items("TSMI_Kolumny"), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem).Select(Function(p) p.Text).ToList
+                        Assert.Contains("Cecha 4", kolumny)
+                        Assert.Contains("Trs_TrSIdDost", kolumny)
+                        Assert.DoesNotContain("Tre_TreID", kolumny)
+                    End Sub)
     End Sub
 
     ''' <summary>The process started with one TrnID: only that WZ; it ends after a clean run, and stays open after an error.</summary>
