@@ -42,8 +42,8 @@ Public Class Form_Pusta
     End Property
 
     ''' <summary>
-    ''' Adds a line and shows the window. "#C" at the start marks an error (red, counted, and logged
-    ''' when JK_Module1._Bledy_Do_Logu is on), "#O" a warning (counted); the mark is not shown.
+    ''' Adds a line and shows the window. "#C" at the start marks an error: red without the mark,
+    ''' counted, and logged when JK_Module1._Bledy_Do_Logu is on.
     ''' </summary>
     Public Sub Form_Status_Dodaj_Opis(Opis As String, Opcja_1 As Boolean, Opcja_2 As String, Opcja_3 As Boolean, Opcja_4 As Boolean)
         Dim okno = Form_Status_Formatka
@@ -53,10 +53,6 @@ Public Class Form_Pusta
             linia.ForeColor = Color.Red
             Form_Status_Bledow += 1
             If _Bledy_Do_Logu Then IO.File.AppendAllText(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Nazwa_Programu & "_bledy.log"), Now & " " & linia.Text & vbCrLf)
-        ElseIf Opis.StartsWith("#O") Then
-            linia.Text = Opis.Substring(2)
-            linia.ForeColor = Color.DarkOrange
-            Form_Status_Ostrzezen += 1
         End If
         linia.EnsureVisible()
         If Not okno.Visible Then okno.Show()

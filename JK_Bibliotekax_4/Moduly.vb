@@ -163,7 +163,7 @@ Public Module JK_Funkcje_Graficzne
 End Module
 
 Public Module Module_Komunikat
-    ''' <summary>A message window: "|" breaks the line; it closes itself after Sekundy seconds when they are more than 0.</summary>
+    ''' <summary>A message window with an OK button: "|" breaks the line; it closes itself after Sekundy seconds when they are more than 0.</summary>
     Public Function JK_Komunikat(Tlo As JK_Funkcje_Graficzne._Tlo, Ikona As JK_Funkcje_Graficzne._Ikona, Tytul As String, Tekst As String,
                                  Tekst_Przycisku_1 As String, Ikona_Przycisku_1 As JK_Funkcje_Graficzne._Button_Ikona,
                                  Tekst_Przycisku_2 As String, Ikona_Przycisku_2 As JK_Funkcje_Graficzne._Button_Ikona,
@@ -172,9 +172,6 @@ Public Module Module_Komunikat
         Using okno As New Form_Komunikat With {.Text = If(Tytul = "", Nazwa_Programu, Tytul),
                                               .BackColor = If(Tlo = JK_Funkcje_Graficzne._Tlo.Ostrzezenie, Color.LightGoldenrodYellow, Color.AliceBlue)}
             okno.Tekst.Text = Tekst.Replace("|", vbCrLf)
-            okno.Dodaj_Przycisk(Tekst_Przycisku_3, Ikona_Przycisku_3, DialogResult.Cancel)
-            okno.Dodaj_Przycisk(Tekst_Przycisku_2, Ikona_Przycisku_2, DialogResult.No)
-            okno.Dodaj_Przycisk(Tekst_Przycisku_1, Ikona_Przycisku_1, DialogResult.OK)
             If Sekundy > 0 Then
                 Dim zegar As New Timer With {.Interval = Sekundy * 1000, .Enabled = True}
                 AddHandler zegar.Tick, Sub()
@@ -190,19 +187,14 @@ End Module
 Public Class Form_Komunikat
     Inherits Form
     Public ReadOnly Tekst As New Label With {.Dock = DockStyle.Fill, .TextAlign = ContentAlignment.MiddleCenter}
-    Private ReadOnly Przyciski As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36, .FlowDirection = FlowDirection.RightToLeft}
 
     Public Sub New()
         ClientSize = New Size(420, 180)
         FormBorderStyle = FormBorderStyle.FixedDialog
         StartPosition = FormStartPosition.CenterScreen
+        Dim przyciski As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 36, .FlowDirection = FlowDirection.RightToLeft}
+        przyciski.Controls.Add(New Button With {.Text = "OK", .DialogResult = DialogResult.OK})
         ' The icon's place: a blank placeholder.
-        Controls.AddRange({Tekst, New Panel With {.Dock = DockStyle.Left, .Width = 56}, Przyciski})
-    End Sub
-
-    ''' <summary>A button when it has an icon or a text; OK is the one of the icons it knows.</summary>
-    Friend Sub Dodaj_Przycisk(Tekst_Przycisku As String, Ikona As JK_Funkcje_Graficzne._Button_Ikona, Wynik As DialogResult)
-        If Tekst_Przycisku = "" AndAlso Ikona = JK_Funkcje_Graficzne._Button_Ikona.Brak Then Exit Sub
-        Przyciski.Controls.Add(New Button With {.Text = If(Tekst_Przycisku = "", Ikona.ToString, Tekst_Przycisku), .DialogResult = Wynik})
+        Controls.AddRange({Tekst, New Panel With {.Dock = DockStyle.Left, .Width = 56}, przyciski})
     End Sub
 End Class
