@@ -88,7 +88,7 @@ Public Class Form_Opcje
 
     Public Sub New()
         BorderStyle = BorderStyle.FixedSingle
-        Size = New Size(600, 240)
+        Size = New Size(600, 190)
         Dim przyciski As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 32, .FlowDirection = FlowDirection.RightToLeft}
         przyciski.Controls.AddRange({Button_Anuluj, Button_Zapisz})
         Controls.AddRange({Tabela, przyciski})

@@ -36,7 +36,7 @@ Public Class JKDGV_Class
         DGV.RowTemplate.Height = Math.Max(DGV.RowTemplate.Height, DGV.Font.Height + 6)
         DGV.Columns.Clear()
         If Czy_Kolumna_Zaznaczenia Then
-            Kolumna_Zaznaczenia = New DataGridViewCheckBoxColumn With {.Name = "JK_Zaznaczenie", .HeaderText = "", .Width = 24}
+            Kolumna_Zaznaczenia = New DataGridViewCheckBoxColumn With {.Name = "JK_Zaznaczenie", .HeaderText = "", .Width = 24, .ReadOnly = True}
             DGV.Columns.Add(Kolumna_Zaznaczenia)
         End If
         For Each k In Kolumny.Lista
