@@ -85,6 +85,7 @@ Module Pomocnik
 
     ''' <summary>Ticks an item row, as a click on its tick cell does.</summary>
     Sub Zaznacz(f As JK_WZ_PW.Form1, Wiersz As Integer)
-        f.DGV.Rows(Wiersz).Cells("JK_Zaznaczenie").Value = True
+        GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(f.DGV, {New DataGridViewCellEventArgs(f.DGV.Columns("JK_Zaznaczenie").Index, Wiersz)})
     End Sub
 End Module
