@@ -14,18 +14,25 @@ Namespace CDNBase
             Return pLogin
         End Function
 
+        ''' <summary>Ends the login and its sessions.</summary>
         Public Sub Logout()
-            If pLogin IsNot Nothing Then pLogin.Ustawienia = Nothing
+            If pLogin Is Nothing Then Exit Sub
+            pLogin.Ustawienia = Nothing
+            For Each sesja In pLogin.Sesje
+                sesja.Polaczenie.Dispose()
+            Next
             pLogin = Nothing
         End Sub
     End Class
 
     Public Class Login
         Friend Ustawienia As ConnectionStringSettings
+        Friend ReadOnly Sesje As New List(Of AdoSessionClass)
 
         Public Function CreateSession() As AdoSessionClass
             If Ustawienia Is Nothing Then Throw New InvalidOperationException("Operator jest wylogowany.")
-            Return New AdoSessionClass(Ustawienia)
+            CreateSession = New AdoSessionClass(Ustawienia)
+            Sesje.Add(CreateSession)
         End Function
     End Class
 
