@@ -150,9 +150,12 @@ Public Class JKDGV_Class
         Wiersz_Sumowania.Text = "Suma  " & String.Join("   ", sumy)
     End Sub
 
-    ''' <summary>Rows as high as their wrapped text, also once the grid is shown.</summary>
+    ''' <summary>Rows as high as the lines of their text, also once the grid is shown.</summary>
     Private Sub DGV_VisibleChanged(sender As Object, e As EventArgs) Handles DGV.VisibleChanged, DGV.DataBindingComplete
-        If DGV.Visible Then DGV.AutoResizeRows()
+        For Each w As DataGridViewRow In DGV.Rows
+            Dim linie = w.Cells.Cast(Of DataGridViewCell).Where(Function(c) c.Visible).Select(Function(c) c.FormattedValue.ToString.Split(ChrW(10)).Length).DefaultIfEmpty(1).Max
+            w.Height = Math.Max(DGV.RowTemplate.Height, linie * (DGV.Font.Height + 2) + 6)
+        Next
     End Sub
 
     ''' <summary>Auto search: typing filters the rows by the column current when it began; Backspace takes a letter back, Escape clears.</summary>
