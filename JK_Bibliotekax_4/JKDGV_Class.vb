@@ -116,6 +116,7 @@ Public Class JKDGV_Class
         If tabela Is Nothing Then Exit Sub
         tabela.DefaultView.RowFilter = If(Filtr_Tekst = "", "", "Convert([" & Filtr_Kolumna & "], 'System.String') LIKE '%" &
                                           Text.RegularExpressions.Regex.Replace(Filtr_Tekst, "[*%\[\]]", "[$0]").Replace("'", "''") & "%'")
+        Po_Zmianie_Wierszy()
     End Sub
 
     ''' <summary>A click on the tick cell ticks or unticks the row.</summary>
@@ -135,10 +136,18 @@ Public Class JKDGV_Class
         Next
     End Sub
 
-    ''' <summary>After each binding or filter: the ticks are gone, and the sums are those of the rows shown.</summary>
-    Private Sub DGV_DataBindingComplete(sender As Object, e As DataGridViewBindingCompleteEventArgs) Handles DGV.DataBindingComplete
-        Ustaw_Enabled()
+    ''' <summary>
+    ''' After each binding or filter, and once the grid is shown: the ticks are gone, the rows are as
+    ''' high as the lines of their text, and the sums are those of the rows shown.
+    ''' </summary>
+    Private Sub Po_Zmianie_Wierszy() Handles DGV.VisibleChanged
         Dim tabela As DataTable = DGV.DataSource
+        If tabela Is Nothing Then Exit Sub
+        Ustaw_Enabled()
+        For Each w As DataGridViewRow In DGV.Rows
+            Dim linie = w.Cells.Cast(Of DataGridViewCell).Where(Function(c) c.Visible).Select(Function(c) c.FormattedValue.ToString.Split(ChrW(10)).Length).DefaultIfEmpty(1).Max
+            w.Height = Math.Max(DGV.RowTemplate.Height, linie * (DGV.Font.Height + 2) + 6)
+        Next
         Dim sumy As New List(Of String)
         For Each kolumna As DataGridViewColumn In DGV.Columns
             If Not kolumna.Visible OrElse Not tabela.Columns.Contains(kolumna.DataPropertyName) Then Continue For
@@ -148,14 +157,6 @@ Public Class JKDGV_Class
             sumy.Add(kolumna.HeaderText & ": " & suma.ToString(kolumna.DefaultCellStyle.Format).Trim)
         Next
         Wiersz_Sumowania.Text = "Suma  " & String.Join("   ", sumy)
-    End Sub
-
-    ''' <summary>Rows as high as the lines of their text, also once the grid is shown.</summary>
-    Private Sub DGV_VisibleChanged(sender As Object, e As EventArgs) Handles DGV.VisibleChanged, DGV.DataBindingComplete
-        For Each w As DataGridViewRow In DGV.Rows
-            Dim linie = w.Cells.Cast(Of DataGridViewCell).Where(Function(c) c.Visible).Select(Function(c) c.FormattedValue.ToString.Split(ChrW(10)).Length).DefaultIfEmpty(1).Max
-            w.Height = Math.Max(DGV.RowTemplate.Height, linie * (DGV.Font.Height + 2) + 6)
-        Next
     End Sub
 
     ''' <summary>Auto search: typing filters the rows by the column current when it began; Backspace takes a letter back, Escape clears.</summary>
