@@ -22,7 +22,7 @@ Public Module JK_Struktury
                           Optional Typ As Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow = Par_Dodatkowy.MyApp_Par_Dodatkowe_Enum_Typ_Elementow.Tekst,
                           Optional Wartosci() As String = Nothing)
             Lista.RemoveAll(Function(p) p.Nazwa = Nazwa)
-            Lista.Add(New Par_Dodatkowy With {.Nazwa = Nazwa, .Domyslna = Domyslna, .Opis = Opis, .Typ = Typ, .Wartosci = Wartosci})
+            Lista.Add(New Par_Dodatkowy With {.Nazwa = Nazwa, .Domyslna = Domyslna, .Typ = Typ, .Wartosci = Wartosci})
         End Sub
 
         Public Class Par_Dodatkowy
@@ -30,7 +30,7 @@ Public Module JK_Struktury
                 Tekst
                 Przełącznik
             End Enum
-            Public Nazwa, Domyslna, Opis As String, Typ As MyApp_Par_Dodatkowe_Enum_Typ_Elementow, Wartosci() As String
+            Public Nazwa, Domyslna As String, Typ As MyApp_Par_Dodatkowe_Enum_Typ_Elementow, Wartosci() As String
         End Class
     End Class
 
