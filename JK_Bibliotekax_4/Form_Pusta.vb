@@ -63,8 +63,7 @@ Public Class Form_Pusta
     End Sub
 
     Public Sub Form_Status_Kasuj_Poprzedne_Statusy()
-        Dim okno = Form_Status_Formatka
-        pLinie.Items.Clear()
+        If pLinie IsNot Nothing Then pLinie.Items.Clear()
         Form_Status_Bledow = 0
         Form_Status_Ostrzezen = 0
     End Sub

@@ -5,6 +5,8 @@
 ''' </summary>
 Module Pomocnik
     Public ReadOnly Komunikaty As New List(Of String)
+    ''' <summary>The log file of errors: the program's name is the test exe's.</summary>
+    Public ReadOnly Log_Bledow As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Testy_bledy.log")
     Private ReadOnly Kolejka As New Concurrent.BlockingCollection(Of Action)
     Private Watek As Threading.Thread
 
@@ -16,13 +18,13 @@ Module Pomocnik
             polecenie.ExecuteNonQuery()
         End Using
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\Testy", False)
-        IO.File.Delete(Plik("..\Testy_bledy.log"))
+        IO.File.Delete(Log_Bledow)
         JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo = Wersja_Demo
         Komunikaty.Clear()
     End Sub
 
     Function Plik(Nazwa As String) As String
-        Return IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Optima", Nazwa.Replace("\", "/")))
+        Return IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Optima", Nazwa)
     End Function
 
     ''' <summary>The rows of a query on the test database.</summary>

@@ -106,7 +106,7 @@ Public Class Testy_Programu
                         Dim linia = CType(f.Form_Status_Formatka.Controls(0), ListView).Items.Cast(Of ListViewItem).Single(Function(l) l.ForeColor = Drawing.Color.Red)
                         Assert.StartsWith("Blad! => ", linia.Text)
                     End Sub)
-        Assert.Contains("Blad! => ", IO.File.ReadAllText(Plik("..\Testy_bledy.log")))
+        Assert.Contains("Blad! => ", IO.File.ReadAllText(Log_Bledow))
     End Sub
 
     ''' <summary>The grids: the refresh button reloads both, typing filters by the current column, and the context menu shows only the columns not locked.</summary>
