@@ -32,8 +32,6 @@ Public Class JKDGV_Class
         Me.DataSource_From = DataSource_From
         Me.DataSource_Where = DataSource_Where
         DGV.AutoGenerateColumns = False
-        ' A row at least one line of the grid's font high.
-        DGV.RowTemplate.Height = Math.Max(DGV.RowTemplate.Height, DGV.Font.Height + 6)
         DGV.Columns.Clear()
         If Czy_Kolumna_Zaznaczenia Then
             Kolumna_Zaznaczenia = New DataGridViewCheckBoxColumn With {.Name = "JK_Zaznaczenie", .HeaderText = "", .Width = 24, .ReadOnly = True}
