@@ -686,8 +686,8 @@ Public Class Form1
                                 docpoz_insert = doc_insert.Elementy.AddNew
 
                                 ' An exception while setting goods, price or description is
-                                ' handled here and does not reach the outer handler. The element
-                                ' stays added and the loop goes on to its deliveries.
+                                ' passed on to the outer handler, which reports it; the PW is
+                                ' then not saved.
                                 Try
                                     Dim Towary As Object = pAppSession_INSERT.CreateObject("CDN.Towary")
                                     Dim Towar_OPT As Object = Towary.Item(" Twr_TwrID = " & t_TwrID)
@@ -706,17 +706,19 @@ Public Class Form1
 
                                 Catch ex As Exception
                                     oo()
+                                    Throw
                                 End Try
                                 '================================================================
                                 If IsNothing(tjk.ListaDostaw) = False Then
                                     Form_Status_Dodaj_Opis_Debug("uzupełnienie cech w PW wybranej pozycji WZ...", False, "", False)
                                     Dim pp = docpoz_insert.CechyDlaDostawy
-                                    ' Per-delivery selection is switched on before deliveries are
+                                    ' Per-delivery selection is switched on and the deliveries set by Optima removed before deliveries are
                                     ' added. The deliveries below are then given one by one with
                                     ' their quantities and features, in the same order as on the
                                     ' WZ item.
                                     docpoz_insert.WyborDostaw = 1
                                     docpoz_insert.UstawDostawy()
+                                    docpoz_insert.UsunDostawy()
                                     For Each ta As JK_Struktury.Dostawy_Class.Dostawa_Class In tjk.ListaDostaw
                                         Dim peoKey = docpoz_insert.Dostawy.AddNew
                                         peoKey.ilosc = ta.Ilosc
@@ -791,7 +793,6 @@ Public Class Form1
                                             End If
                                         End If
                                     Next
-                                    docpoz_insert.UsunDostawy()
                                     '================================================================
                                 End If
 

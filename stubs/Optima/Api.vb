@@ -266,7 +266,6 @@ Namespace CDNHlmn
         Public ReadOnly Dostawy As New DostawyElem(Me)
         ''' <summary>The features a delivery added with Dostawy.AddNew starts with.</summary>
         Public ReadOnly CechyDlaDostawy As New DostawaElem
-        Friend Ustawione As Integer
 
         Public WriteOnly Property Towar As CDNTwrb1.Towar
             Set(value As CDNTwrb1.Towar)
@@ -274,14 +273,13 @@ Namespace CDNHlmn
             End Set
         End Property
 
-        ''' <summary>The deliveries given from now on are this element's: the ones it had go at UsunDostawy.</summary>
+        ''' <summary>Optima assigns the element's deliveries from stock here; the stand-in keeps no stock and assigns none.</summary>
         Public Sub UstawDostawy()
-            Ustawione = Dostawy.Count
         End Sub
 
+        ''' <summary>Removes all the element's deliveries.</summary>
         Public Sub UsunDostawy()
-            Dostawy.Lista.RemoveRange(0, Ustawione)
-            Ustawione = 0
+            Dostawy.Lista.Clear()
         End Sub
     End Class
 

@@ -93,10 +93,14 @@ Public Class Testy_Programu
         Assert.Equal({2, 1, "Nieokreślony", 0, 12.5D}, {pw("trn_magzrdid"), pw("trn_podid"), pw("trn_podnazwa1"), pw("trn_bufor"), pw("tre_cenawwd")})
     End Sub
 
-    <Fact>
-    Sub Blad_generowania_trafia_do_okna_statusu_i_logu()
+    ''' <summary>An unknown link attribute, and goods no longer in the company's list.</summary>
+    <Theory>
+    <InlineData("99", "")>
+    <InlineData("", "ALTER TABLE cdn.traelem DROP CONSTRAINT traelem_tre_twrid_fkey; DELETE FROM cdn.towary WHERE twr_twrid = 1")>
+    Sub Blad_generowania_trafia_do_okna_statusu_i_logu(ID_Atrybutu As String, Zmiana_Bazy As String)
         Od_Nowa(False)
-        JK_Bibliotekax_4.JK_Rejestry.Rejestr_Zapisz("ID atrybutu dla infomacji o powiązanych dokumentach", "99")
+        If ID_Atrybutu <> "" Then JK_Bibliotekax_4.JK_Rejestry.Rejestr_Zapisz("ID atrybutu dla infomacji o powiązanych dokumentach", ID_Atrybutu)
+        If Zmiana_Bazy <> "" Then Sql(Zmiana_Bazy)
         Na_Watku_UI(Sub()
                         Dim f = Uruchom()
                         Wybierz_WZ(f, "WZ/1/2026")
