@@ -417,12 +417,8 @@ Public Class Form1
 
             .WierszSumowania_Ukryj()
 
-            Dim KS_Konf As New JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class
-            ' KS_Konf now refers to the same object as pKolumny_Dok, so the change below is made
-            ' to the document grid's own column setup.
-            KS_Konf = pKolumny_Dok
             ' Only the "PW" column is changed here. Every other argument is Nothing.
-            KS_Konf.Zmien_Parametry_Kolumny(DGV_DOK, "PW", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, My.Resources.Resources.Puste_16x16, False, Nothing, Nothing)
+            pKolumny_Dok.Zmien_Parametry_Kolumny(DGV_DOK, "PW", Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, My.Resources.Resources.Puste_16x16, False, Nothing, Nothing)
 
 
             .Odswiez_DGV(True, Nothing, False)
@@ -513,7 +509,7 @@ Public Class Form1
                         ' The WZ is loaded by the TrnID currently chosen in the list, or by the
                         ' one passed on the command line.
                         DokumentHaMag_OPT = DokumentyHaMag_OPT.Item("Trn_TrnID = " & Current_WZ_TrnID)
-                        Dim Pozycje As New CDNHlmn.ElementHaMag
+                        Dim Pozycje As CDNHlmn.ElementHaMag
                         ' Only "TAK", ignoring case, gives 1 (leave in buffer). Any other text
                         ' gives 0.
                         Dim the_ZostawićWBuforze As Integer = IIf(JK_Rejestry.Rejestr_Odczytaj("Czy pozostawić dokument w buforze", False).ToString.Trim.ToUpper = "TAK", 1, 0)
@@ -570,8 +566,6 @@ Public Class Form1
                             Dim array_wartosci As New List(Of Object)
                             Dim temp_Werst As DataGridViewRow
 
-
-                            Dim tk1 As KeyValuePair(Of Integer, JK_Bibliotekax_4.JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class)
 
                             ' Keys are row indexes in DGV, so the grid must not be reloaded
                             ' between ticking rows and this read.
@@ -681,7 +675,7 @@ Public Class Form1
                                 '-----------------------------------------------------------------
                                 '--- przepisanie towaru z WZ na PW
                                 '-----------------------------------------------------------------
-                                Dim docpoz_insert As New CDNHlmn.ElementHaMag
+                                Dim docpoz_insert As CDNHlmn.ElementHaMag
 
                                 docpoz_insert = doc_insert.Elementy.AddNew
 
@@ -711,7 +705,6 @@ Public Class Form1
                                 '================================================================
                                 If IsNothing(tjk.ListaDostaw) = False Then
                                     Form_Status_Dodaj_Opis_Debug("uzupełnienie cech w PW wybranej pozycji WZ...", False, "", False)
-                                    Dim pp = docpoz_insert.CechyDlaDostawy
                                     ' Per-delivery selection is switched on and the deliveries set by Optima removed before deliveries are
                                     ' added. The deliveries below are then given one by one with
                                     ' their quantities and features, in the same order as on the
@@ -723,7 +716,7 @@ Public Class Form1
                                         Dim peoKey = docpoz_insert.Dostawy.AddNew
                                         peoKey.ilosc = ta.Ilosc
                                         If IsNothing(ta.Kod_1) = False Then
-                                            If ta.Kod_1.Trim.Trim <> "" Then
+                                            If ta.Kod_1.Trim <> "" Then
                                                 peoKey.Cecha1_Format = ta.Format_1
                                                 peoKey.Cecha1_Kod = ta.Kod_1
                                                 peoKey.Cecha1_Wartosc = ta.Wartosc_1

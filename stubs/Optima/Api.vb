@@ -263,9 +263,7 @@ Namespace CDNHlmn
         Public TowarID, WyborDostaw As Integer
         Public TowarKod As String = "", TowarNazwa As String = "", TowarOpis As String = "", JM As String = ""
         Public CenaWWD, CenaT As Decimal
-        Public ReadOnly Dostawy As New DostawyElem(Me)
-        ''' <summary>The features a delivery added with Dostawy.AddNew starts with.</summary>
-        Public ReadOnly CechyDlaDostawy As New DostawaElem
+        Public ReadOnly Dostawy As New DostawyElem
 
         Public WriteOnly Property Towar As CDNTwrb1.Towar
             Set(value As CDNTwrb1.Towar)
@@ -285,11 +283,6 @@ Namespace CDNHlmn
 
     Public Class DostawyElem
         Friend ReadOnly Lista As New List(Of DostawaElem)
-        Private ReadOnly Element As ElementHaMag
-
-        Friend Sub New(element As ElementHaMag)
-            Me.Element = element
-        End Sub
 
         Public ReadOnly Property Count As Integer
             Get
@@ -302,7 +295,7 @@ Namespace CDNHlmn
         End Function
 
         Public Function AddNew() As DostawaElem
-            AddNew = Element.CechyDlaDostawy.Kopia
+            AddNew = New DostawaElem
             Lista.Add(AddNew)
         End Function
     End Class
@@ -315,10 +308,6 @@ Namespace CDNHlmn
         Public Cecha1_Wartosc As String = "", Cecha2_Wartosc As String = "", Cecha3_Wartosc As String = "", Cecha4_Wartosc As String = "", Cecha5_Wartosc As String = "",
                Cecha6_Wartosc As String = "", Cecha7_Wartosc As String = "", Cecha8_Wartosc As String = "", Cecha9_Wartosc As String = "", Cecha10_Wartosc As String = ""
         Public Cecha1_Format, Cecha2_Format, Cecha3_Format, Cecha4_Format, Cecha5_Format, Cecha6_Format, Cecha7_Format, Cecha8_Format, Cecha9_Format, Cecha10_Format As Integer
-
-        Friend Function Kopia() As DostawaElem
-            Return CType(MemberwiseClone(), DostawaElem)
-        End Function
     End Class
 
 End Namespace
