@@ -303,7 +303,7 @@ Public Class Form1
 
 
         '-------------------------------------------------------------------------
-        '--- Konfiguracja kolumn DGV 
+        '--- Konfiguracja kolumn DGV_DOK 
         '-------------------------------------------------------------------------
         With pKolumny_Dok
             .AddNew(New JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class.Kolumna_Class With {
@@ -485,7 +485,7 @@ Public Class Form1
         ' The setting is converted to Integer implicitly. Non-numeric text throws here, before
         ' login and outside the Try block.
         Dim the_ID_atrybutu_dla_info_o_powiazanych_dokum As Integer = JK_Rejestry.Rejestr_Odczytaj("ID atrybutu dla infomacji o powiązanych dokumentach", False).ToString.Trim
-        Dim the_CzyKontrahentPW_naPodstawieWZ As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Kontrahent PW", False).ToString.Trim = "na podstawie dokumentu WZ", False, True)
+        Dim the_CzyKontrahentPW_Nieokreslony As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Kontrahent PW", False).ToString.Trim = "na podstawie dokumentu WZ", False, True)
         '---------------------------------------------
         '===========================================================================
         Dim AppLOGIN_INSERT As CDNBase.Application
@@ -509,15 +509,15 @@ Public Class Form1
                         ' The WZ is loaded by the TrnID currently chosen in the list, or by the
                         ' one passed on the command line.
                         DokumentHaMag_OPT = DokumentyHaMag_OPT.Item("Trn_TrnID = " & Current_WZ_TrnID)
-                        Dim Pozycje As CDNHlmn.ElementHaMag
+                        Dim Pozycja As CDNHlmn.ElementHaMag
                         ' Only "TAK", ignoring case, gives 1 (leave in buffer). Any other text
                         ' gives 0.
                         Dim the_ZostawićWBuforze As Integer = IIf(JK_Rejestry.Rejestr_Odczytaj("Czy pozostawić dokument w buforze", False).ToString.Trim.ToUpper = "TAK", 1, 0)
-                        Dim the_CenaNaPodstawieWZ As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Cenę na dokumencie ustawić jako", False).ToString.Trim.ToUpper = "cena z wartością 0".ToUpper, True, False)
+                        Dim the_CenaZerowa As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Cenę na dokumencie ustawić jako", False).ToString.Trim.ToUpper = "cena z wartością 0".ToUpper, True, False)
 
                         ' The warehouse ID setting is converted to Integer even when the WZ
                         ' warehouse is chosen, so it must be numeric in every case.
-                        Dim the_MagByc_INNY_ID As Integer = JK_Rejestry.Rejestr_Odczytaj("ID magazynu docelowego dla PW", False).ToString.Trim
+                        Dim the_Magazyn_PW_ID As Integer = JK_Rejestry.Rejestr_Odczytaj("ID magazynu docelowego dla PW", False).ToString.Trim
                         ' Any value other than "dokumentu WZ", ignoring case, makes the PW
                         ' warehouse come from the setting "ID magazynu docelowego dla PW".
                         Dim the_Magazyn_PW_naPodstawieWZ As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Magazyn PW na podstawie", False).ToString.Trim.ToUpper = "dokumentu WZ".ToUpper, True, False)
@@ -552,16 +552,16 @@ Public Class Form1
                             If the_Magazyn_PW_naPodstawieWZ = True Then
                                 doc_insert.MagazynZrodlowyID = DokumentHaMag_OPT.MagazynZrodlowyID
                             Else
-                                doc_insert.MagazynZrodlowyID = the_MagByc_INNY_ID
+                                doc_insert.MagazynZrodlowyID = the_Magazyn_PW_ID
                             End If
 
-                            If the_CzyKontrahentPW_naPodstawieWZ = True Then
+                            If the_CzyKontrahentPW_Nieokreslony = True Then
                                 doc_insert.Podmiot = pAppSession_INSERT.CreateObject("CDN.Kontrahenci").Item(" Knt_KntID = 1")
                             Else
                                 doc_insert.Podmiot = pAppSession_INSERT.CreateObject("CDN.Kontrahenci").Item(" Knt_KntID = " & DokumentHaMag_OPT.PodID)
                             End If
 
-                            Dim RDgv_DGV_DOK As Dictionary(Of Integer, JK_Bibliotekax_4.JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class)
+                            Dim Zaznaczone_Wiersze_DGV As Dictionary(Of Integer, JK_Bibliotekax_4.JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class)
                             Dim list_Tre_TreID As New List(Of Integer)
                             Dim array_wartosci As New List(Of Object)
                             Dim temp_Werst As DataGridViewRow
@@ -569,9 +569,9 @@ Public Class Form1
 
                             ' Keys are row indexes in DGV, so the grid must not be reloaded
                             ' between ticking rows and this read.
-                            RDgv_DGV_DOK = JKDGV.GetChecked_Dictionary()
+                            Zaznaczone_Wiersze_DGV = JKDGV.GetChecked_Dictionary()
 
-                            For Each kvPar As KeyValuePair(Of Integer, JK_Bibliotekax_4.JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class) In RDgv_DGV_DOK
+                            For Each kvPar As KeyValuePair(Of Integer, JK_Bibliotekax_4.JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class) In Zaznaczone_Wiersze_DGV
 
                                 temp_Werst = DGV.Rows(kvPar.Key)
                                 ' The source query joins TraElem to TraSElem, so one WZ item gives
@@ -592,17 +592,17 @@ Public Class Form1
                                 ' Each chosen item is read again from the WZ object, not from the
                                 ' grid, so values edited in the ERP after the grid was loaded are
                                 ' used.
-                                Pozycje = DokumentHaMag_OPT.Elementy(" Tre_TreID = " & ID_wsr)
-                                Form_Status_Dodaj_Opis_Debug("Wybrana pozycja WZ:" & Pozycje.TowarKod, False, "", False)
+                                Pozycja = DokumentHaMag_OPT.Elementy(" Tre_TreID = " & ID_wsr)
+                                Form_Status_Dodaj_Opis_Debug("Wybrana pozycja WZ:" & Pozycja.TowarKod, False, "", False)
                                 Form_Status_Dodaj_Opis_Debug("zapamiętanie cech wybranej pozycji WZ...", False, "", False)
                                 Dim tjk As New JK_Struktury.Dostawy_Class
                                 Dim tdd As JK_Struktury.Dostawy_Class.Dostawa_Class
                                 ' Each WZ delivery is kept with its own quantity. An item
                                 ' delivered from two lots therefore keeps two quantities, each
                                 ' with its own features.
-                                For i_tjK As Integer = 0 To Pozycje.Dostawy.Count - 1
+                                For i_tjK As Integer = 0 To Pozycja.Dostawy.Count - 1
                                     Dim tDost As CDNHlmn.DostawaElem
-                                    tDost = Pozycje.Dostawy.Item(i_tjK)
+                                    tDost = Pozycja.Dostawy.Item(i_tjK)
                                     tdd = New JK_Struktury.Dostawy_Class.Dostawa_Class
                                     With tdd
                                         .Ilosc = tDost.Ilosc
@@ -662,7 +662,7 @@ Public Class Form1
                                     End With
                                     tjk.Dodaj_Dostawe(tdd)
                                 Next
-                                array_wartosci.Add({Pozycje.CenaWWD, Pozycje.TowarOpis, Pozycje.TowarID, tjk})
+                                array_wartosci.Add({Pozycja.CenaWWD, Pozycja.TowarOpis, Pozycja.TowarID, tjk})
                             Next
                             For Each k As Object In array_wartosci
                                 Dim tjk As JK_Struktury.Dostawy_Class = k(3)
@@ -690,7 +690,7 @@ Public Class Form1
                                     ' True when the price setting is "cena z wartością 0", and
                                     ' then the PW price is 0. For any other value the WZ CenaWWD
                                     ' is copied.
-                                    If the_CenaNaPodstawieWZ = True Then
+                                    If the_CenaZerowa = True Then
                                         docpoz_insert.CenaT = 0
                                     Else
                                         docpoz_insert.CenaT = k(0)
@@ -858,7 +858,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub DGV_RowPrePaint(sender As Object, e As DataGridViewRowPrePaintEventArgs) Handles DGV_DOK.RowPrePaint
+    Private Sub DGV_DOK_RowPrePaint(sender As Object, e As DataGridViewRowPrePaintEventArgs) Handles DGV_DOK.RowPrePaint
         If e.RowIndex > -1 Then
 
         End If
