@@ -280,7 +280,7 @@ Public Class Form1
         '-------------------------------------------------------------------------
         SQL_Tabele_From = " CDN.TraElem INNER JOIN CDN.TraSElem ON CDN.TraElem.TrE_TrEID = CDN.TraSElem.TrS_TrEId LEFT OUTER JOIN CDN.TraSElemCechy ON CDN.TraSElem.TrS_TrSID = CDN.TraSElemCechy.TsC_TrSID "
         '-------------------------------------------------------------------------
-        JKDGV = New JK_Bibliotekax_4.JKDGV_Class(DGV, pKolumny, New CheckBox With {.Name = "CheckBox_EitOnGrid", .Checked = False},
+        JKDGV = New JK_Bibliotekax_4.JKDGV_Class(DGV, pKolumny, New CheckBox With {.Name = "CheckBox_EditOnGrid", .Checked = False},
                                                         Nothing, Nothing, Nothing,
                                                         New CheckBox With {.Name = "CheckBox_AutoSzukanie", .Checked = True},
                                                         Button_Odswiez,
@@ -396,7 +396,7 @@ Public Class Form1
         '-------------------------------------------------------------------------
         '--- przygotowanie frazu SQL
         '-------------------------------------------------------------------------
-        JKDGV_Dok = New JK_Bibliotekax_4.JKDGV_Class(DGV_DOK, pKolumny_Dok, New CheckBox With {.Name = "CheckBox_EitOnGrid", .Checked = False},
+        JKDGV_Dok = New JK_Bibliotekax_4.JKDGV_Class(DGV_DOK, pKolumny_Dok, New CheckBox With {.Name = "CheckBox_EditOnGrid", .Checked = False},
                                                         Nothing, Nothing, Nothing,
                                                         New CheckBox With {.Name = "CheckBox_AutoSzukanie", .Checked = True},
                                                         Button_Odswiez,
@@ -564,7 +564,7 @@ Public Class Form1
                             Dim Zaznaczone_Wiersze_DGV As Dictionary(Of Integer, JK_Bibliotekax_4.JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class)
                             Dim list_Tre_TreID As New List(Of Integer)
                             Dim array_wartosci As New List(Of Object)
-                            Dim temp_Werst As DataGridViewRow
+                            Dim temp_Wiersz As DataGridViewRow
 
 
                             ' Keys are row indexes in DGV, so the grid must not be reloaded
@@ -573,16 +573,16 @@ Public Class Form1
 
                             For Each kvPar As KeyValuePair(Of Integer, JK_Bibliotekax_4.JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class) In Zaznaczone_Wiersze_DGV
 
-                                temp_Werst = DGV.Rows(kvPar.Key)
+                                temp_Wiersz = DGV.Rows(kvPar.Key)
                                 ' The source query joins TraElem to TraSElem, so one WZ item gives
                                 ' one grid row per delivery sub-element. Deduplicating by
                                 ' Tre_TreID makes each item get copied once. All of its deliveries
                                 ' are then copied, not only the ticked rows, so ticking any one
                                 ' delivery row of an item brings in every delivery of that item.
-                                If list_Tre_TreID.Contains(temp_Werst.Cells("Tre_TreID").Value) = True Then
+                                If list_Tre_TreID.Contains(temp_Wiersz.Cells("Tre_TreID").Value) = True Then
                                     Continue For
                                 Else
-                                    list_Tre_TreID.Add(temp_Werst.Cells("Tre_TreID").Value)
+                                    list_Tre_TreID.Add(temp_Wiersz.Cells("Tre_TreID").Value)
                                 End If
 
 
@@ -595,16 +595,16 @@ Public Class Form1
                                 Pozycja = DokumentHaMag_OPT.Elementy(" Tre_TreID = " & ID_wsr)
                                 Form_Status_Dodaj_Opis_Debug("Wybrana pozycja WZ:" & Pozycja.TowarKod, False, "", False)
                                 Form_Status_Dodaj_Opis_Debug("zapamiętanie cech wybranej pozycji WZ...", False, "", False)
-                                Dim tjk As New JK_Struktury.Dostawy_Class
-                                Dim tdd As JK_Struktury.Dostawy_Class.Dostawa_Class
+                                Dim tDostawy As New JK_Struktury.Dostawy_Class
+                                Dim tDostawa As JK_Struktury.Dostawy_Class.Dostawa_Class
                                 ' Each WZ delivery is kept with its own quantity. An item
                                 ' delivered from two lots therefore keeps two quantities, each
                                 ' with its own features.
-                                For i_tjK As Integer = 0 To Pozycja.Dostawy.Count - 1
+                                For i_Dostawy As Integer = 0 To Pozycja.Dostawy.Count - 1
                                     Dim tDost As CDNHlmn.DostawaElem
-                                    tDost = Pozycja.Dostawy.Item(i_tjK)
-                                    tdd = New JK_Struktury.Dostawy_Class.Dostawa_Class
-                                    With tdd
+                                    tDost = Pozycja.Dostawy.Item(i_Dostawy)
+                                    tDostawa = New JK_Struktury.Dostawy_Class.Dostawa_Class
+                                    With tDostawa
                                         .Ilosc = tDost.Ilosc
                                         ' Only feature slots with a non-blank code are kept. Slots
                                         ' are copied by position, so feature 3 on the WZ goes into
@@ -660,12 +660,12 @@ Public Class Form1
                                             .Wartosc_10 = tDost.Cecha10_Wartosc
                                         End If
                                     End With
-                                    tjk.Dodaj_Dostawe(tdd)
+                                    tDostawy.Dodaj_Dostawe(tDostawa)
                                 Next
-                                array_wartosci.Add({Pozycja.CenaWWD, Pozycja.TowarOpis, Pozycja.TowarID, tjk})
+                                array_wartosci.Add({Pozycja.CenaWWD, Pozycja.TowarOpis, Pozycja.TowarID, tDostawy})
                             Next
                             For Each k As Object In array_wartosci
-                                Dim tjk As JK_Struktury.Dostawy_Class = k(3)
+                                Dim tDostawy As JK_Struktury.Dostawy_Class = k(3)
                                 Dim t_TwrID As Integer = k(2)
 
 
@@ -703,7 +703,7 @@ Public Class Form1
                                     Throw
                                 End Try
                                 '================================================================
-                                If IsNothing(tjk.ListaDostaw) = False Then
+                                If IsNothing(tDostawy.ListaDostaw) = False Then
                                     Form_Status_Dodaj_Opis_Debug("uzupełnienie cech w PW wybranej pozycji WZ...", False, "", False)
                                     ' Per-delivery selection is switched on and the deliveries set by Optima removed before deliveries are
                                     ' added. The deliveries below are then given one by one with
@@ -712,77 +712,77 @@ Public Class Form1
                                     docpoz_insert.WyborDostaw = 1
                                     docpoz_insert.UstawDostawy()
                                     docpoz_insert.UsunDostawy()
-                                    For Each ta As JK_Struktury.Dostawy_Class.Dostawa_Class In tjk.ListaDostaw
-                                        Dim peoKey = docpoz_insert.Dostawy.AddNew
-                                        peoKey.ilosc = ta.Ilosc
+                                    For Each ta As JK_Struktury.Dostawy_Class.Dostawa_Class In tDostawy.ListaDostaw
+                                        Dim dostawa_insert = docpoz_insert.Dostawy.AddNew
+                                        dostawa_insert.ilosc = ta.Ilosc
                                         If IsNothing(ta.Kod_1) = False Then
                                             If ta.Kod_1.Trim <> "" Then
-                                                peoKey.Cecha1_Format = ta.Format_1
-                                                peoKey.Cecha1_Kod = ta.Kod_1
-                                                peoKey.Cecha1_Wartosc = ta.Wartosc_1
+                                                dostawa_insert.Cecha1_Format = ta.Format_1
+                                                dostawa_insert.Cecha1_Kod = ta.Kod_1
+                                                dostawa_insert.Cecha1_Wartosc = ta.Wartosc_1
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_2) = False Then
                                             If ta.Kod_2.Trim <> "" Then
-                                                peoKey.Cecha2_Format = ta.Format_2
-                                                peoKey.Cecha2_Kod = ta.Kod_2
-                                                peoKey.Cecha2_Wartosc = ta.Wartosc_2
+                                                dostawa_insert.Cecha2_Format = ta.Format_2
+                                                dostawa_insert.Cecha2_Kod = ta.Kod_2
+                                                dostawa_insert.Cecha2_Wartosc = ta.Wartosc_2
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_3) = False Then
                                             If ta.Kod_3.Trim <> "" Then
-                                                peoKey.Cecha3_Format = ta.Format_3
-                                                peoKey.Cecha3_Kod = ta.Kod_3
-                                                peoKey.Cecha3_Wartosc = ta.Wartosc_3
+                                                dostawa_insert.Cecha3_Format = ta.Format_3
+                                                dostawa_insert.Cecha3_Kod = ta.Kod_3
+                                                dostawa_insert.Cecha3_Wartosc = ta.Wartosc_3
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_4) = False Then
                                             If ta.Kod_4.Trim <> "" Then
-                                                peoKey.Cecha4_Format = ta.Format_4
-                                                peoKey.Cecha4_Kod = ta.Kod_4
-                                                peoKey.Cecha4_Wartosc = ta.Wartosc_4
+                                                dostawa_insert.Cecha4_Format = ta.Format_4
+                                                dostawa_insert.Cecha4_Kod = ta.Kod_4
+                                                dostawa_insert.Cecha4_Wartosc = ta.Wartosc_4
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_5) = False Then
                                             If ta.Kod_5.Trim <> "" Then
-                                                peoKey.Cecha5_Format = ta.Format_5
-                                                peoKey.Cecha5_Kod = ta.Kod_5
-                                                peoKey.Cecha5_Wartosc = ta.Wartosc_5
+                                                dostawa_insert.Cecha5_Format = ta.Format_5
+                                                dostawa_insert.Cecha5_Kod = ta.Kod_5
+                                                dostawa_insert.Cecha5_Wartosc = ta.Wartosc_5
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_6) = False Then
                                             If ta.Kod_6.Trim <> "" Then
-                                                peoKey.Cecha6_Format = ta.Format_6
-                                                peoKey.Cecha6_Kod = ta.Kod_6
-                                                peoKey.Cecha6_Wartosc = ta.Wartosc_6
+                                                dostawa_insert.Cecha6_Format = ta.Format_6
+                                                dostawa_insert.Cecha6_Kod = ta.Kod_6
+                                                dostawa_insert.Cecha6_Wartosc = ta.Wartosc_6
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_7) = False Then
                                             If ta.Kod_7.Trim <> "" Then
-                                                peoKey.Cecha7_Format = ta.Format_7
-                                                peoKey.Cecha7_Kod = ta.Kod_7
-                                                peoKey.Cecha7_Wartosc = ta.Wartosc_7
+                                                dostawa_insert.Cecha7_Format = ta.Format_7
+                                                dostawa_insert.Cecha7_Kod = ta.Kod_7
+                                                dostawa_insert.Cecha7_Wartosc = ta.Wartosc_7
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_8) = False Then
                                             If ta.Kod_8.Trim <> "" Then
-                                                peoKey.Cecha8_Format = ta.Format_8
-                                                peoKey.Cecha8_Kod = ta.Kod_8
-                                                peoKey.Cecha8_Wartosc = ta.Wartosc_8
+                                                dostawa_insert.Cecha8_Format = ta.Format_8
+                                                dostawa_insert.Cecha8_Kod = ta.Kod_8
+                                                dostawa_insert.Cecha8_Wartosc = ta.Wartosc_8
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_9) = False Then
                                             If ta.Kod_9.Trim <> "" Then
-                                                peoKey.Cecha9_Format = ta.Format_9
-                                                peoKey.Cecha9_Kod = ta.Kod_9
-                                                peoKey.Cecha9_Wartosc = ta.Wartosc_9
+                                                dostawa_insert.Cecha9_Format = ta.Format_9
+                                                dostawa_insert.Cecha9_Kod = ta.Kod_9
+                                                dostawa_insert.Cecha9_Wartosc = ta.Wartosc_9
                                             End If
                                         End If
                                         If IsNothing(ta.Kod_10) = False Then
                                             If ta.Kod_10.Trim <> "" Then
-                                                peoKey.Cecha10_Format = ta.Format_10
-                                                peoKey.Cecha10_Kod = ta.Kod_10
-                                                peoKey.Cecha10_Wartosc = ta.Wartosc_10
+                                                dostawa_insert.Cecha10_Format = ta.Format_10
+                                                dostawa_insert.Cecha10_Kod = ta.Kod_10
+                                                dostawa_insert.Cecha10_Wartosc = ta.Wartosc_10
                                             End If
                                         End If
                                     Next
