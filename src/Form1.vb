@@ -252,7 +252,7 @@ Public Class Form1
                     .DGV_CellAlignment = DataGridViewContentAlignment.MiddleLeft,
                     .DGV_ColumnHeaderText = "Cecha " & id,
                     .DGV_Display_Format = "",
-                    .DGV_DomyslnieWidoczna = IIf(id <= 3, True, False),
+                    .DGV_DomyslnieWidoczna = id <= 3,
                     .DGV_TylkoDoOdczytu = True,
                     .DGV_ToolTipText = "",
                     .DGV_WrapMode = True,
@@ -485,7 +485,7 @@ Public Class Form1
         ' The setting is converted to Integer implicitly. Non-numeric text throws here, before
         ' login and outside the Try block.
         Dim the_ID_atrybutu_dla_info_o_powiazanych_dokum As Integer = JK_Rejestry.Rejestr_Odczytaj("ID atrybutu dla infomacji o powiązanych dokumentach", False).ToString.Trim
-        Dim the_CzyKontrahentPW_Nieokreslony As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Kontrahent PW", False).ToString.Trim = "na podstawie dokumentu WZ", False, True)
+        Dim the_CzyKontrahentPW_Nieokreslony As Boolean = JK_Rejestry.Rejestr_Odczytaj("Kontrahent PW", False).ToString.Trim <> "na podstawie dokumentu WZ"
         '---------------------------------------------
         '===========================================================================
         Dim AppLOGIN_INSERT As CDNBase.Application
@@ -513,14 +513,14 @@ Public Class Form1
                         ' Only "TAK", ignoring case, gives 1 (leave in buffer). Any other text
                         ' gives 0.
                         Dim the_ZostawićWBuforze As Integer = IIf(JK_Rejestry.Rejestr_Odczytaj("Czy pozostawić dokument w buforze", False).ToString.Trim.ToUpper = "TAK", 1, 0)
-                        Dim the_CenaZerowa As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Cenę na dokumencie ustawić jako", False).ToString.Trim.ToUpper = "cena z wartością 0".ToUpper, True, False)
+                        Dim the_CenaZerowa As Boolean = JK_Rejestry.Rejestr_Odczytaj("Cenę na dokumencie ustawić jako", False).ToString.Trim.ToUpper = "cena z wartością 0".ToUpper
 
                         ' The warehouse ID setting is converted to Integer even when the WZ
                         ' warehouse is chosen, so it must be numeric in every case.
                         Dim the_Magazyn_PW_ID As Integer = JK_Rejestry.Rejestr_Odczytaj("ID magazynu docelowego dla PW", False).ToString.Trim
                         ' Any value other than "dokumentu WZ", ignoring case, makes the PW
                         ' warehouse come from the setting "ID magazynu docelowego dla PW".
-                        Dim the_Magazyn_PW_naPodstawieWZ As Boolean = IIf(JK_Rejestry.Rejestr_Odczytaj("Magazyn PW na podstawie", False).ToString.Trim.ToUpper = "dokumentu WZ".ToUpper, True, False)
+                        Dim the_Magazyn_PW_naPodstawieWZ As Boolean = JK_Rejestry.Rejestr_Odczytaj("Magazyn PW na podstawie", False).ToString.Trim.ToUpper = "dokumentu WZ".ToUpper
 
                         '====================================================================================================
                         Form_Status_Dodaj_Opis_Debug("generowanie dokumentu PW...", False, "", False)
